@@ -521,9 +521,9 @@ Partial Public Class LoadComannd
     Sub updateCommandItemEnableStatus()
         ' Cleared per pass so the log entry at the end covers only this refresh.
         Me.m_diagnostic_msg = String.Empty
-        Dim n As Integer = Me.m_stripContainer.Controls.Count
+        Dim n As Integer = Me.m_stripContainer.TopToolStripPanel.Controls.Count
         For i As Integer = 0 To n - 1
-            Dim ctrl As Control = Me.m_stripContainer.TopToolStripPanel.Controls(0)
+            Dim ctrl As Control = Me.m_stripContainer.TopToolStripPanel.Controls(i)
             If TypeOf ctrl Is MenuStrip Then
                 For Each m As ToolStripMenuItem In CType(ctrl, MenuStrip).Items
                     updateMenuBarItems(m)

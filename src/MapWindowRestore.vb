@@ -50,7 +50,7 @@ Friend Class MapWindowRestore
             exists = row IsNot Nothing
         Finally
             ' The COM cursor is released even when reading the row fails.
-            If cur IsNot Nothing Then System.Runtime.InteropServices.Marshal.ReleaseComObject(cur)
+            If cur IsNot Nothing AndAlso System.Runtime.InteropServices.Marshal.IsComObject(cur) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(cur)
         End Try
         Dim sql As String = ""
         If exists Then

@@ -20,7 +20,7 @@ Module OpenLmsDatabase
             Exit Sub
         End If
         openLmsFile(openFileDialog1.FileName, hwnd,  checkLMSDB)
-        If workspace IsNot Nothing Then
+        If workspace IsNot Nothing AndAlso Marshal.IsComObject(workspace) Then
             ' FinalReleaseComObject drops every reference held through this wrapper, so any other
             ' variable holding this object can no longer use it.
             Marshal.FinalReleaseComObject(workspace)

@@ -16,6 +16,15 @@ Public Class TocCommandSystem
 
     Private m_commands As CommandSystem = Nothing
 
+    ''' <summary>Keeps the TOC, its menu and the commands; the TOC's clicks and the menu's popup go to the handlers below.</summary>
+    Public Sub setMenu(ByVal tocCtl As ESRI.ArcGIS.TOCControl.ITOCControl2, ByVal menu As Menu, ByVal commands As CommandSystem)
+        toc = CType(tocCtl, ESRI.ArcGIS.TOCControl.TOCControl)
+        tocMenu = CType(menu, ContextMenu)
+        m_commands = commands
+        AddHandler toc.OnMouseDown, AddressOf handler_toc_mousedown
+        AddHandler tocMenu.Popup, AddressOf handler_tocmenu_popup
+    End Sub
+
     Public Sub handler_toc_menu_click(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
             Dim mnuitem As MenuItem = sender
