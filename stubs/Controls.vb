@@ -26,22 +26,29 @@ Namespace ESRI.ArcGIS.Controls
     ''' <summary>Gives the active view and map of a map control or TOC control hook.</summary>
     Public Class HookHelperClass
         Implements IHookHelper
+        Private m_hook As Object
+
+        ''' <summary>An AxMapControl or its MapControl (any IMapControl2), or a TOC control.</summary>
         Public Property Hook() As Object Implements IHookHelper.Hook
             Get
-                Throw New NotImplementedException()
+                Return m_hook
             End Get
             Set(ByVal value As Object)
-                Throw New NotImplementedException()
+                m_hook = value
             End Set
         End Property
         Public ReadOnly Property ActiveView() As IActiveView Implements IHookHelper.ActiveView
             Get
-                Throw New NotImplementedException()
+                If TypeOf m_hook Is IMapControl2 Then Return CType(m_hook, IMapControl2).ActiveView
+                If TypeOf m_hook Is ESRI.ArcGIS.TOCControl.ITOCControl2 Then Return CType(m_hook, ESRI.ArcGIS.TOCControl.ITOCControl2).ActiveView
+                Return Nothing
             End Get
         End Property
         Public ReadOnly Property FocusMap() As IMap Implements IHookHelper.FocusMap
             Get
-                Throw New NotImplementedException()
+                Dim view As IActiveView = ActiveView
+                If view Is Nothing Then Return Nothing
+                Return view.FocusMap
             End Get
         End Property
     End Class
@@ -50,6 +57,10 @@ Namespace ESRI.ArcGIS.Controls
     ''' visible layers and raises the map control's OnSelectionChanged.</summary>
     Public Class ControlsSelectFeaturesToolClass
         Implements ICommand, ITool
+        ''' <summary>How far from a feature, in pixels, a click still hits it.</summary>
+        Private Const Tolerance As Integer = 4
+        Private m_ax As ESRI.ArcGIS.MapControl.AxMapControl
+
         Public ReadOnly Property Bitmap() As Integer Implements ICommand.Bitmap
             Get
                 Return 0
@@ -60,14 +71,16 @@ Namespace ESRI.ArcGIS.Controls
                 Return "选择要素"
             End Get
         End Property
+        ''' <summary>True while this tool is the map's current tool.</summary>
         Public ReadOnly Property Checked() As Boolean Implements ICommand.Checked
             Get
-                Throw New NotImplementedException()
+                Return m_ax IsNot Nothing AndAlso m_ax.CurrentTool Is Me
             End Get
         End Property
+        ''' <summary>True when the map has a layer.</summary>
         Public ReadOnly Property Enabled() As Boolean Implements ICommand.Enabled
             Get
-                Throw New NotImplementedException()
+                Return m_ax IsNot Nothing AndAlso m_ax.Map.LayerCount > 0
             End Get
         End Property
         Public ReadOnly Property Tooltip() As String Implements ICommand.Tooltip
@@ -77,11 +90,25 @@ Namespace ESRI.ArcGIS.Controls
         End Property
         Public Sub OnClick() Implements ICommand.OnClick
         End Sub
+        ''' <summary>Keeps the map control (AxMapControl or its MapControl); another hook is ignored.</summary>
         Public Sub OnCreate(ByVal hook As Object) Implements ICommand.OnCreate
-            Throw New NotImplementedException()
+            Dim ax As ESRI.ArcGIS.MapControl.AxMapControl = ESRI.ArcGIS.MapControl.AxMapControl.FromHook(hook)
+            If ax IsNot Nothing Then m_ax = ax
         End Sub
+        ''' <summary>A left click replaces the selection with the features near the point.</summary>
         Public Sub OnMouseDown(ByVal button As Integer, ByVal shift As Integer, ByVal x As Integer, ByVal y As Integer) Implements ITool.OnMouseDown
-            Throw New NotImplementedException()
+            If m_ax Is Nothing OrElse button <> 1 Then Return
+            Dim map As MapClass = CType(m_ax.Map, MapClass)
+            map.ClearSelection()
+            For Each lyr As IFeatureLayer In map.FeatureLayers(True)
+                For Each f As ESRI.ArcGIS.Geodatabase.IFeature In ESRI.ArcGIS.MapControl.AxMapControl.Features(lyr)
+                    Dim pt As IPoint = CType(f.Shape, IPoint)
+                    Dim p As PointF = m_ax.ToScreen(pt.X, pt.Y)
+                    If Math.Abs(p.X - x) <= Tolerance AndAlso Math.Abs(p.Y - y) <= Tolerance Then map.SelectFeature(lyr, f)
+                Next
+            Next
+            m_ax.RaiseSelectionChanged()
+            m_ax.ActiveView.Refresh()
         End Sub
         Public Sub OnMouseMove(ByVal button As Integer, ByVal shift As Integer, ByVal x As Integer, ByVal y As Integer) Implements ITool.OnMouseMove
         End Sub
