@@ -80,6 +80,8 @@ Partial Public Class FrmLMS
 		cmdLoader.toolContainer = theToolContainer
 
 		cmdLoader.readMenuXML(comfilepath)
+		' Mono sizes an auto-sized tool panel for a single row; unsized, the panel's own layout fits all its rows.
+		theToolContainer.TopToolStripPanel.AutoSize = False
 
 		Dim toolbar As ToolStrip = Me.getToolBarByName("MainTool", "主工具条")
 		Dim scaleBarCtl As ScaleBar = New ScaleBar(CType(mapcontrol, Object), toolbar)

@@ -21,6 +21,8 @@ Namespace Global.MelreRia.LMS.LMS_Control
 
         Public Sub New()
             Dim split As New SplitContainer
+            split.Size = New Size(800, 600)
+            split.SplitterDistance = 180
             split.Dock = DockStyle.Fill
             split.FixedPanel = FixedPanel.Panel1
             m_toc.Dock = DockStyle.Fill

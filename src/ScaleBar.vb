@@ -7,13 +7,12 @@ Imports ESRI.ArcGIS.MapControl
 Public Class ScaleBar
     Private m_ax As AxMapControl
     Private WithEvents m_map As MapControl
-    Private WithEvents m_box As New ToolStripTextBox
+    Private WithEvents m_box As New ToolStripComboBox
 
     Public Sub New(ByVal map As Object, ByVal toolbar As ToolStrip)
         m_ax = CType(map, AxMapControl)
         m_map = m_ax.Object
-        m_box.ToolTipText = "比例尺"
-        toolbar.Items.Add(New ToolStripLabel("1:"))
+        toolbar.Items.Add(New ToolStripLabel("比例尺 1:"))
         toolbar.Items.Add(m_box)
     End Sub
 
