@@ -110,17 +110,21 @@ Namespace Global.MelreRia.LMS.Survey.CommBase
             File.AppendAllText(Path.Combine(Application.StartupPath, "lms.log"), Now.ToString("yyyy-MM-dd HH:mm:ss ") & text & vbCrLf)
         End Sub
 
-        Public Sub setDatabase2Config(ByVal dbType As String, ByVal dbPath As String)
+        ''' <summary>The program's config, read afresh from its file (Mono's RefreshSection does not reload it).</summary>
+        Private Function openConfig() As Configuration
             Dim map As New ExeConfigurationFileMap
             map.ExeConfigFilename = AppDomain.CurrentDomain.SetupInformation.ConfigurationFile
-            Dim config As Configuration = ConfigurationManager.OpenMappedExeConfiguration(map, ConfigurationUserLevel.None)
+            Return ConfigurationManager.OpenMappedExeConfiguration(map, ConfigurationUserLevel.None)
+        End Function
+
+        Public Sub setDatabase2Config(ByVal dbType As String, ByVal dbPath As String)
+            Dim config As Configuration = openConfig()
             Dim settings As KeyValueConfigurationCollection = config.AppSettings.Settings
             settings.Remove("DBType")
             settings.Add("DBType", dbType)
             settings.Remove("DBPath")
             settings.Add("DBPath", dbPath)
             config.Save(ConfigurationSaveMode.Modified)
-            ConfigurationManager.RefreshSection("appSettings")
         End Sub
 
         ''' <summary>
@@ -128,9 +132,10 @@ Namespace Global.MelreRia.LMS.Survey.CommBase
         ''' configured or the database can't be opened.
         ''' </summary>
         Public Function Connect_SDE_MDB() As Boolean
-            Dim dbType As String = ConfigurationManager.AppSettings("DBType")
-            Dim dbPath As String = ConfigurationManager.AppSettings("DBPath")
-            If String.IsNullOrEmpty(dbType) OrElse String.IsNullOrEmpty(dbPath) Then Return False
+            Dim settings As KeyValueConfigurationCollection = openConfig().AppSettings.Settings
+            If settings("DBType") Is Nothing OrElse settings("DBPath") Is Nothing Then Return False
+            Dim dbType As String = settings("DBType").Value
+            Dim dbPath As String = settings("DBPath").Value
             dbPath = Path.Combine(Application.StartupPath, dbPath)
             Try
                 Select Case dbType

@@ -37,6 +37,8 @@ Partial Public Class FrmLMS
 	End Sub
 
 	Private Sub FrmLMS_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+		' LMS_Closing has already run; a Cancel there keeps the window, its map and its extent as they are.
+		If e.Cancel Then Exit Sub
 		InvokeCloseCommands()
 	End Sub
 

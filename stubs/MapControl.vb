@@ -355,6 +355,11 @@ Namespace ESRI.ArcGIS.MapControl
             If (keyData And Keys.KeyCode) = Keys.Tab Then Return MyBase.IsInputKey(keyData)
             Return True
         End Function
+
+        ''' <summary>Typed characters stay with the map (a letter such as E is not a menu's access key here).</summary>
+        Protected Overrides Function IsInputChar(ByVal charCode As Char) As Boolean
+            Return True
+        End Function
 #End Region
     End Class
 
