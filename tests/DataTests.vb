@@ -14,6 +14,16 @@ Public Class DataTests
         Invoke(Nothing, GetType(FrmLMS).Assembly.GetType("MelreRia.LMS.Survey.LmsMainForm.OpenLmsDatabase"), "openLmsFile", file, hWnd, checkLMSDB)
     End Sub
 
+    ''' <summary>The file name box of Mono's open dialog (its only editable combo box).</summary>
+    Private Function FileNameBox(ByVal root As Control) As ComboBox
+        For Each c As Control In root.Controls
+            If TypeOf c Is ComboBox AndAlso CType(c, ComboBox).DropDownStyle = ComboBoxStyle.DropDown Then Return CType(c, ComboBox)
+            Dim found As ComboBox = FileNameBox(c)
+            If found IsNot Nothing Then Return found
+        Next
+        Return Nothing
+    End Function
+
     Private Function ConfigValue(ByVal key As String) As String
         Dim map As New ExeConfigurationFileMap With {.ExeConfigFilename = AppDomain.CurrentDomain.SetupInformation.ConfigurationFile}
         Return ConfigurationManager.OpenMappedExeConfiguration(map, ConfigurationUserLevel.None).AppSettings.Settings(key).Value
@@ -26,8 +36,14 @@ Public Class DataTests
             Dim db As String = UseFreshDatabase()
             Dim lms As String = Path.ChangeExtension(db, ".lms")
             File.WriteAllText(lms, "DBTYPE=SDE" & vbLf & "DATABASE=" & Path.GetFileName(db) & vbLf)
+            AnswerNext("", Sub(f)
+                               FileNameBox(f).Text = lms
+                               ClickButton(f, "Open")
+                           End Sub)
             AnswerNext("FrmUserCheckIn", Sub(f) SignIn(f, "other"))
-            OpenFile(frm, lms, True)
+            Dim cmd As New CmdOpenLmsFile
+            cmd.OnCreate(MapOf(frm).Object)
+            cmd.OnClick()
             Assert.Equal("SDE", ConfigValue("DBType"))
             Assert.Equal(db, CommMod.m_pWorkSpace.PathName)
             Assert.Equal("LMS-Survey(" & db & ")", frm.Text)
