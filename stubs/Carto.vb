@@ -171,9 +171,6 @@ Namespace ESRI.ArcGIS.Carto
             m_index += 1
             Return m_features(m_index - 1)
         End Function
-        Public Sub Reset() Implements IEnumFeature.Reset
-            m_index = 0
-        End Sub
     End Class
 
     ''' <summary>A point feature layer. Each new layer gets a colour of its own from a small palette.</summary>

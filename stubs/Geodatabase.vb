@@ -12,12 +12,10 @@ Namespace ESRI.ArcGIS.Geodatabase
 
     Public Enum esriDatasetType
         esriDTFeatureClass = 5
-        esriDTTable = 10
     End Enum
 
     Public Interface IEnumDataset
         Function [Next]() As IDataset
-        Sub Reset()
     End Interface
 
     Public Interface IDataset
@@ -48,7 +46,6 @@ Namespace ESRI.ArcGIS.Geodatabase
     End Interface
 
     Public Interface ITable
-        Function FindField(ByVal name As String) As Integer
         Function Search(ByVal queryFilter As IQueryFilter, ByVal recycling As Boolean) As ICursor
     End Interface
 
@@ -69,7 +66,6 @@ Namespace ESRI.ArcGIS.Geodatabase
     End Interface
 
     Public Interface IFeatureClass
-        ReadOnly Property AliasName() As String
         Function Search(ByVal filter As IQueryFilter, ByVal recycling As Boolean) As IFeatureCursor
     End Interface
 
@@ -79,7 +75,6 @@ Namespace ESRI.ArcGIS.Geodatabase
 
     Public Interface IEnumFeature
         Function [Next]() As IFeature
-        Sub Reset()
     End Interface
 
     Public Interface IGeoDataset

@@ -6,7 +6,7 @@
 ' - File GDB: the folder holds the SQLite file under the fixed name "gdb.sqlite".
 ' - SDE: the property "DATABASE" of the connection properties names the SQLite file.
 ' The stand-in's own layout in that database:
-' - GDB_FEATURECLASSES(NAME TEXT PRIMARY KEY, ALIAS TEXT, SRCODE INTEGER) lists the point feature
+' - GDB_FEATURECLASSES(NAME TEXT PRIMARY KEY, SRCODE INTEGER) lists the point feature
 '   classes, SRCODE being the factory code of their spatial reference (SpatialReferenceEnvironmentClass).
 ' - Each feature class is a table (OBJECTID INTEGER PRIMARY KEY, SHAPE_X REAL, SHAPE_Y REAL, ...attributes).
 ' - Any other table is a plain table (e.g. DM_DIC).
@@ -82,7 +82,7 @@ Namespace ESRI.ArcGIS.Geodatabase
 
     ''' <summary>One SQLite database with one open connection (see the top of this file).</summary>
     Public Class SqliteWorkspace
-        Implements IWorkspace, IWorkspaceEdit, IFeatureWorkspace, IDisposable
+        Implements IWorkspace, IWorkspaceEdit, IFeatureWorkspace
         Private ReadOnly m_pathName As String
         Private m_conn As SqliteConnection
         Private m_tx As SqliteTransaction
@@ -144,23 +144,13 @@ Namespace ESRI.ArcGIS.Geodatabase
             End Get
         End Property
 
-        ''' <summary>Feature classes (esriDTFeatureClass) or plain tables (esriDTTable).</summary>
+        ''' <summary>The feature classes (the only dataset type asked for).</summary>
         Public ReadOnly Property Datasets(ByVal datasetType As esriDatasetType) As IEnumDataset Implements IWorkspace.Datasets
             Get
                 Dim list As New List(Of IDataset)
-                Dim classes As New List(Of String)
                 If HasTable("GDB_FEATURECLASSES") Then
                     For Each r As Object() In Query("SELECT NAME FROM GDB_FEATURECLASSES ORDER BY NAME").Rows
-                        classes.Add(CStr(r(0)))
-                    Next
-                End If
-                If datasetType = esriDatasetType.esriDTFeatureClass Then
-                    For Each name As String In classes
-                        list.Add(OpenFeatureClass(name))
-                    Next
-                ElseIf datasetType = esriDatasetType.esriDTTable Then
-                    For Each r As Object() In Query("SELECT name FROM sqlite_master WHERE type = 'table' AND name NOT LIKE 'sqlite%' AND name <> 'GDB_FEATURECLASSES' ORDER BY name").Rows
-                        If Not classes.Contains(CStr(r(0)), StringComparer.OrdinalIgnoreCase) Then list.Add(New TableClass(Me, CStr(r(0))))
+                        list.Add(OpenFeatureClass(CStr(r(0))))
                     Next
                 End If
                 Return New EnumDatasetClass(list)
@@ -195,20 +185,20 @@ Namespace ESRI.ArcGIS.Geodatabase
         Public Function OpenFeatureClass(ByVal name As String) As IFeatureClass Implements IFeatureWorkspace.OpenFeatureClass
             Dim found As RowSet = Nothing
             If HasTable("GDB_FEATURECLASSES") Then
-                found = Query("SELECT NAME, ALIAS, SRCODE FROM GDB_FEATURECLASSES WHERE NAME = @n COLLATE NOCASE", "@n", name)
+                found = Query("SELECT NAME, SRCODE FROM GDB_FEATURECLASSES WHERE NAME = @n COLLATE NOCASE", "@n", name)
             End If
             If found Is Nothing OrElse found.Rows.Count = 0 OrElse Not HasTable(CStr(found.Rows(0)(0))) Then
                 Throw New ArgumentException("Feature class not found: " & name, "name")
             End If
             Dim r As Object() = found.Rows(0)
             Dim sr As ISpatialReference = Nothing
-            If Not IsDBNull(r(2)) Then
-                Dim code As Integer = CInt(r(2))
+            If Not IsDBNull(r(1)) Then
+                Dim code As Integer = CInt(r(1))
                 Dim env As New SpatialReferenceEnvironmentClass()
                 sr = If(code = SpatialReferenceEnvironmentClass.GcsCode, CType(env.CreateGeographicCoordinateSystem(code), ISpatialReference),
                         env.CreateProjectedCoordinateSystem(code))
             End If
-            Return New FeatureClassClass(Me, CStr(r(0)), If(IsDBNull(r(1)), CStr(r(0)), CStr(r(1))), sr)
+            Return New FeatureClassClass(Me, CStr(r(0)), sr)
         End Function
 
         ''' <summary>Begins the edit transaction; throws while already editing.</summary>
@@ -237,18 +227,6 @@ Namespace ESRI.ArcGIS.Geodatabase
         ''' <summary>No-op: the edit session's transaction holds every change.</summary>
         Public Sub StopEditOperation() Implements IWorkspaceEdit.StopEditOperation
         End Sub
-
-        ''' <summary>Rolls back an open edit session and closes the connection.</summary>
-        Public Sub Dispose() Implements IDisposable.Dispose
-            If m_tx IsNot Nothing Then
-                m_tx.Rollback()
-                m_tx = Nothing
-            End If
-            If m_conn IsNot Nothing Then
-                m_conn.Dispose()
-                m_conn = Nothing
-            End If
-        End Sub
     End Class
 
     ''' <summary>Field names and rows of a query, read into memory.</summary>
@@ -275,9 +253,6 @@ Namespace ESRI.ArcGIS.Geodatabase
             m_next += 1
             Return m_items(m_next - 1)
         End Function
-        Public Sub Reset() Implements IEnumDataset.Reset
-            m_next = 0
-        End Sub
     End Class
 
     ''' <summary>A plain table of the workspace (name as stored in the database).</summary>
@@ -302,11 +277,6 @@ Namespace ESRI.ArcGIS.Geodatabase
             End Get
         End Property
 
-        ''' <summary>Index of a field, ignoring case; -1 when absent.</summary>
-        Public Function FindField(ByVal name As String) As Integer Implements ITable.FindField
-            Return m_ws.Query("SELECT * FROM " & SqliteWorkspace.Quote(m_name) & " LIMIT 0").FindField(name)
-        End Function
-
         ''' <summary>SELECT * of the table, with the filter's where clause as it is when it has one.</summary>
         Friend Function Read(ByVal filter As IQueryFilter) As RowSet
             Dim sql As String = "SELECT * FROM " & SqliteWorkspace.Quote(m_name)
@@ -328,24 +298,17 @@ Namespace ESRI.ArcGIS.Geodatabase
         End Sub
     End Class
 
-    ''' <summary>A point feature class: its table plus alias and spatial reference from GDB_FEATURECLASSES.</summary>
+    ''' <summary>A point feature class: its table plus its spatial reference from GDB_FEATURECLASSES.</summary>
     Public Class FeatureClassClass
         Inherits TableClass
         Implements IFeatureClass, IGeoDataset
-        Private ReadOnly m_alias As String
         Private ReadOnly m_sr As ISpatialReference
 
-        Friend Sub New(ByVal ws As SqliteWorkspace, ByVal name As String, ByVal aliasName As String, ByVal sr As ISpatialReference)
+        Friend Sub New(ByVal ws As SqliteWorkspace, ByVal name As String, ByVal sr As ISpatialReference)
             MyBase.New(ws, name)
-            m_alias = aliasName
             m_sr = sr
         End Sub
 
-        Public ReadOnly Property AliasName() As String Implements IFeatureClass.AliasName
-            Get
-                Return m_alias
-            End Get
-        End Property
         Public ReadOnly Property SpatialReference() As ISpatialReference Implements IGeoDataset.SpatialReference
             Get
                 Return m_sr

@@ -3,9 +3,6 @@
 Namespace cvshareLib
     Public Enum emVarShareValueType
         vtypeBool = 0
-        vtypeInt = 1
-        vtypeDouble = 2
-        vtypeString = 3
     End Enum
 
     Public Interface IVarShare
@@ -29,12 +26,6 @@ Namespace cvshareLib
         End Sub
 
         Public Sub PutVar(ByVal name As String, ByVal valueType As emVarShareValueType, ByVal value As Object) Implements IVarShare.PutVar
-            Select Case valueType
-                Case emVarShareValueType.vtypeBool : value = CBool(value)
-                Case emVarShareValueType.vtypeInt : value = CInt(value)
-                Case emVarShareValueType.vtypeDouble : value = CDbl(value)
-                Case Else : value = CStr(value)
-            End Select
             SyncLock m_store
                 m_store(name) = value
             End SyncLock
