@@ -70,28 +70,12 @@ Namespace ESRI.ArcGIS.Carto
     ''' <summary>The map: its layers, spatial reference and feature selection.</summary>
     Public Class MapClass
         Implements IMap, IBasicMap
-        Private m_name As String = "Layers"
-        Private m_sr As ISpatialReference
         Private m_layers As New List(Of ILayer)
         ' Selected features, one entry per layer and OID.
         Private m_selection As New List(Of KeyValuePair(Of ILayer, IFeature))
 
-        Public Property Name() As String Implements IMap.Name
-            Get
-                Return m_name
-            End Get
-            Set(ByVal value As String)
-                m_name = value
-            End Set
-        End Property
+        Public Property Name() As String = "Layers" Implements IMap.Name
         Public Property SpatialReference() As ISpatialReference Implements IMap.SpatialReference
-            Get
-                Return m_sr
-            End Get
-            Set(ByVal value As ISpatialReference)
-                m_sr = value
-            End Set
-        End Property
         Public ReadOnly Property LayerCount() As Integer Implements IMap.LayerCount
             Get
                 Return m_layers.Count
@@ -178,10 +162,6 @@ Namespace ESRI.ArcGIS.Carto
         Implements IGeoFeatureLayer
         Private Shared ReadOnly s_palette() As Color = {Color.Red, Color.Blue, Color.Green, Color.DarkOrange, Color.Magenta, Color.Brown, Color.Teal, Color.Black}
         Private Shared s_next As Integer
-        Private m_name As String = ""
-        Private m_visible As Boolean = True
-        Private m_featureClass As IFeatureClass
-        Private m_renderer As IFeatureRenderer
 
         Public Sub New()
             Dim color As IColor = New RgbColorClass
@@ -191,66 +171,22 @@ Namespace ESRI.ArcGIS.Carto
             symbol.Color = color
             Dim renderer As ISimpleRenderer = New SimpleRendererClass
             renderer.Symbol = symbol
-            m_renderer = renderer
+            Me.Renderer = renderer
         End Sub
 
-        Public Property Name() As String Implements ILayer.Name
-            Get
-                Return m_name
-            End Get
-            Set(ByVal value As String)
-                m_name = value
-            End Set
-        End Property
-        Public Property Visible() As Boolean Implements ILayer.Visible
-            Get
-                Return m_visible
-            End Get
-            Set(ByVal value As Boolean)
-                m_visible = value
-            End Set
-        End Property
+        Public Property Name() As String = "" Implements ILayer.Name
+        Public Property Visible() As Boolean = True Implements ILayer.Visible
         Public Property FeatureClass() As IFeatureClass Implements IFeatureLayer.FeatureClass
-            Get
-                Return m_featureClass
-            End Get
-            Set(ByVal value As IFeatureClass)
-                m_featureClass = value
-            End Set
-        End Property
         Public Property Renderer() As IFeatureRenderer Implements IGeoFeatureLayer.Renderer
-            Get
-                Return m_renderer
-            End Get
-            Set(ByVal value As IFeatureRenderer)
-                m_renderer = value
-            End Set
-        End Property
     End Class
 
     ''' <summary>A layer holding other layers; hiding it hides them.</summary>
     Public Class GroupLayerClass
         Implements IGroupLayer, ICompositeLayer
-        Private m_name As String = ""
-        Private m_visible As Boolean = True
         Private m_layers As New List(Of ILayer)
 
-        Public Property Name() As String Implements ILayer.Name
-            Get
-                Return m_name
-            End Get
-            Set(ByVal value As String)
-                m_name = value
-            End Set
-        End Property
-        Public Property Visible() As Boolean Implements ILayer.Visible
-            Get
-                Return m_visible
-            End Get
-            Set(ByVal value As Boolean)
-                m_visible = value
-            End Set
-        End Property
+        Public Property Name() As String = "" Implements ILayer.Name
+        Public Property Visible() As Boolean = True Implements ILayer.Visible
         Public ReadOnly Property Count() As Integer Implements ICompositeLayer.Count
             Get
                 Return m_layers.Count
@@ -269,15 +205,6 @@ Namespace ESRI.ArcGIS.Carto
     ''' <summary>Draws every feature of a layer with one symbol.</summary>
     Public Class SimpleRendererClass
         Implements ISimpleRenderer
-        Private m_symbol As ISymbol
-
         Public Property Symbol() As ISymbol Implements ISimpleRenderer.Symbol
-            Get
-                Return m_symbol
-            End Get
-            Set(ByVal value As ISymbol)
-                m_symbol = value
-            End Set
-        End Property
     End Class
 End Namespace

@@ -26,21 +26,13 @@ Namespace ESRI.ArcGIS.Controls
     ''' <summary>Gives the active view and map of a map control or TOC control hook.</summary>
     Public Class HookHelperClass
         Implements IHookHelper
-        Private m_hook As Object
 
         ''' <summary>An AxMapControl or its MapControl (any IMapControl2), or a TOC control.</summary>
         Public Property Hook() As Object Implements IHookHelper.Hook
-            Get
-                Return m_hook
-            End Get
-            Set(ByVal value As Object)
-                m_hook = value
-            End Set
-        End Property
         Public ReadOnly Property ActiveView() As IActiveView Implements IHookHelper.ActiveView
             Get
-                If TypeOf m_hook Is IMapControl2 Then Return CType(m_hook, IMapControl2).ActiveView
-                If TypeOf m_hook Is ESRI.ArcGIS.TOCControl.ITOCControl2 Then Return CType(m_hook, ESRI.ArcGIS.TOCControl.ITOCControl2).ActiveView
+                If TypeOf Hook Is IMapControl2 Then Return CType(Hook, IMapControl2).ActiveView
+                If TypeOf Hook Is ESRI.ArcGIS.TOCControl.ITOCControl2 Then Return CType(Hook, ESRI.ArcGIS.TOCControl.ITOCControl2).ActiveView
                 Return Nothing
             End Get
         End Property

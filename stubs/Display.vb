@@ -22,30 +22,12 @@ Namespace ESRI.ArcGIS.Display
     ''' <summary>A colour kept as a Windows COLORREF (ColorTranslator.ToWin32/FromWin32).</summary>
     Public Class RgbColorClass
         Implements IColor
-        Private m_rgb As Integer
-
         Public Property RGB() As Integer Implements IColor.RGB
-            Get
-                Return m_rgb
-            End Get
-            Set(ByVal value As Integer)
-                m_rgb = value
-            End Set
-        End Property
     End Class
 
     ''' <summary>A point symbol: the map draws it as a plain dot of its colour.</summary>
     Public Class SimpleMarkerSymbolClass
         Implements ISimpleMarkerSymbol
-        Private m_color As IColor = New RgbColorClass
-
-        Public Property Color() As IColor Implements ISimpleMarkerSymbol.Color
-            Get
-                Return m_color
-            End Get
-            Set(ByVal value As IColor)
-                m_color = value
-            End Set
-        End Property
+        Public Property Color() As IColor = New RgbColorClass Implements ISimpleMarkerSymbol.Color
     End Class
 End Namespace

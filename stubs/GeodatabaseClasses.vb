@@ -68,16 +68,7 @@ Namespace ESRI.ArcGIS.Geodatabase
     ''' <summary>Where clause of a search; empty or Nothing reads every row.</summary>
     Public Class QueryFilterClass
         Implements IQueryFilter
-        Private m_where As String = ""
-
-        Public Property WhereClause() As String Implements IQueryFilter.WhereClause
-            Get
-                Return m_where
-            End Get
-            Set(ByVal value As String)
-                m_where = value
-            End Set
-        End Property
+        Public Property WhereClause() As String = "" Implements IQueryFilter.WhereClause
     End Class
 
     ''' <summary>One SQLite database with one open connection (see the top of this file).</summary>

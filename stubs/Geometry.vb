@@ -49,106 +49,46 @@ End Namespace
 Namespace ESRI.ArcGIS.Geometry
     Public Class PointClass
         Implements IPoint
-        Private m_x, m_y As Double
-        Private m_sr As ISpatialReference
 
         Public Property X() As Double Implements IPoint.X
-            Get
-                Return m_x
-            End Get
-            Set(ByVal value As Double)
-                m_x = value
-            End Set
-        End Property
         Public Property Y() As Double Implements IPoint.Y
-            Get
-                Return m_y
-            End Get
-            Set(ByVal value As Double)
-                m_y = value
-            End Set
-        End Property
         Public Property SpatialReference() As ISpatialReference Implements IGeometry.SpatialReference
-            Get
-                Return m_sr
-            End Get
-            Set(ByVal value As ISpatialReference)
-                m_sr = value
-            End Set
-        End Property
         ''' <summary>Same reference, or Nothing on either side: only the reference is set.</summary>
         Public Sub Project(ByVal newReferenceSystem As ISpatialReference) Implements IPoint.Project
-            If m_sr IsNot Nothing AndAlso newReferenceSystem IsNot Nothing AndAlso
-                    m_sr.FactoryCode <> newReferenceSystem.FactoryCode Then
-                Dim xy As Double() = SpatialReferenceEnvironmentClass.Transform(m_sr.FactoryCode,
-                    newReferenceSystem.FactoryCode, m_x, m_y)
-                m_x = xy(0)
-                m_y = xy(1)
+            If SpatialReference IsNot Nothing AndAlso newReferenceSystem IsNot Nothing AndAlso
+                    SpatialReference.FactoryCode <> newReferenceSystem.FactoryCode Then
+                Dim xy As Double() = SpatialReferenceEnvironmentClass.Transform(SpatialReference.FactoryCode,
+                    newReferenceSystem.FactoryCode, X, Y)
+                X = xy(0)
+                Y = xy(1)
             End If
-            m_sr = newReferenceSystem
+            SpatialReference = newReferenceSystem
         End Sub
     End Class
 
     Public Class EnvelopeClass
         Implements IEnvelope
-        Private m_xMin, m_yMin, m_xMax, m_yMax As Double
-        Private m_sr As ISpatialReference
 
         Public Property XMin() As Double Implements IEnvelope.XMin
-            Get
-                Return m_xMin
-            End Get
-            Set(ByVal value As Double)
-                m_xMin = value
-            End Set
-        End Property
         Public Property YMin() As Double Implements IEnvelope.YMin
-            Get
-                Return m_yMin
-            End Get
-            Set(ByVal value As Double)
-                m_yMin = value
-            End Set
-        End Property
         Public Property XMax() As Double Implements IEnvelope.XMax
-            Get
-                Return m_xMax
-            End Get
-            Set(ByVal value As Double)
-                m_xMax = value
-            End Set
-        End Property
         Public Property YMax() As Double Implements IEnvelope.YMax
-            Get
-                Return m_yMax
-            End Get
-            Set(ByVal value As Double)
-                m_yMax = value
-            End Set
-        End Property
         Public ReadOnly Property Width() As Double Implements IEnvelope.Width
             Get
-                Return m_xMax - m_xMin
+                Return XMax - XMin
             End Get
         End Property
         Public ReadOnly Property Height() As Double Implements IEnvelope.Height
             Get
-                Return m_yMax - m_yMin
+                Return YMax - YMin
             End Get
         End Property
         Public Property SpatialReference() As ISpatialReference Implements IGeometry.SpatialReference
-            Get
-                Return m_sr
-            End Get
-            Set(ByVal value As ISpatialReference)
-                m_sr = value
-            End Set
-        End Property
         Public Sub PutCoords(ByVal xMin As Double, ByVal yMin As Double, ByVal xMax As Double, ByVal yMax As Double) Implements IEnvelope.PutCoords
-            m_xMin = xMin
-            m_yMin = yMin
-            m_xMax = xMax
-            m_yMax = yMax
+            Me.XMin = xMin
+            Me.YMin = yMin
+            Me.XMax = xMax
+            Me.YMax = yMax
         End Sub
     End Class
 End Namespace
