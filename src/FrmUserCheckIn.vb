@@ -1,9 +1,7 @@
+' Plain stand-in for the sign-in: no user store exists in this code, so any user name is taken
+' (the password is not checked). See README.md.
 Imports MelreRia.LMS.Survey.CommBase
 
-''' <summary>
-''' Plain stand-in for the sign-in: no user store exists in this code, so any user name is
-''' taken (the password is not checked). See README.md.
-''' </summary>
 Public Class FrmUserCheckIn
     Inherits Form
 
