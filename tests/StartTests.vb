@@ -10,14 +10,14 @@ Public Class StartTests
         Try
             Dim map As ESRI.ArcGIS.MapControl.AxMapControl = MapOf(frm)
             Assert.Equal("LMS-Survey(" & CommMod.m_pWorkSpace.PathName & ")", frm.Text)
-            Dim panel As ToolStripPanel = CType(GetField(frm, "theToolContainer"), ToolStripContainer).TopToolStripPanel
+            Dim panel As ToolStripPanel = ToolPanelOf(frm)
             Dim menu As MenuStrip = panel.Controls.OfType(Of MenuStrip)().Single()
             Assert.Equal("视图(&V)", menu.Items(1).Text)
             Assert.True(panel.Controls.ContainsKey("MainTool") AndAlso panel.Controls.ContainsKey("EditTool"))
             Assert.Equal(1, map.Map.LayerCount)
             Assert.Equal(2, CType(map.Map.Layer(0), ICompositeLayer).Count)
             Assert.Equal(2383, map.SpatialReference.FactoryCode)
-            Assert.Equal(6, CType(GetField(frm, "theStatusBar"), StatusBar).Panels.Count)
+            Assert.Equal(6, StatusBarOf(frm).Panels.Count)
             Assert.Equal("tester", CommMod.G_strUserName)
         Finally
             CloseMain(frm)
@@ -35,7 +35,7 @@ Public Class CommandFileTests
         Dim frm As FrmLMS = Nothing
         Try
             frm = OpenMain("Plan")
-            Dim panel As ToolStripPanel = CType(GetField(frm, "theToolContainer"), ToolStripContainer).TopToolStripPanel
+            Dim panel As ToolStripPanel = ToolPanelOf(frm)
             Assert.Equal("规划(&P)", panel.Controls.OfType(Of MenuStrip)().Single().Items(2).Text)
             Assert.StartsWith("LMS-Plan(", frm.Text)
         Finally
@@ -48,13 +48,13 @@ Public Class CommandFileTests
     Public Sub ToolClick_MakesTheToolCurrent_AndTheButtonFollowsIt()
         Dim frm As FrmLMS = OpenMain()
         Try
-            Dim panel As ToolStripPanel = CType(GetField(frm, "theToolContainer"), ToolStripContainer).TopToolStripPanel
+            Dim panel As ToolStripPanel = ToolPanelOf(frm)
             Dim button As ToolStripButton = CType(CType(panel.Controls("EditTool"), ToolStrip).Items(0), ToolStripButton)
             button.PerformClick()
             Dim tool As Object = MapOf(frm).CurrentTool
             Assert.IsType(Of ESRI.ArcGIS.Controls.ControlsSelectFeaturesToolClass)(tool)
             Assert.True(button.Checked)
-            Assert.Equal("操作：选择要素", CType(GetField(frm, "theStatusBar"), StatusBar).Panels(0).Text)
+            Assert.Equal("操作：选择要素", StatusBarOf(frm).Panels(0).Text)
             button.PerformClick()
             Assert.Same(tool, MapOf(frm).CurrentTool)
         Finally
@@ -66,11 +66,11 @@ Public Class CommandFileTests
     Public Sub MenuClick_RunsTheCommand_AndCloseConnectionClearsTheMap()
         Dim frm As FrmLMS = OpenMain()
         Try
-            Dim panel As ToolStripPanel = CType(GetField(frm, "theToolContainer"), ToolStripContainer).TopToolStripPanel
+            Dim panel As ToolStripPanel = ToolPanelOf(frm)
             Dim file As ToolStripMenuItem = CType(panel.Controls.OfType(Of MenuStrip)().Single().Items(0), ToolStripMenuItem)
             file.DropDownItems.OfType(Of ToolStripMenuItem)().Single(Function(i) i.Text = "关闭连接").PerformClick()
             Assert.Equal(0, MapOf(frm).Map.LayerCount)
-            Assert.Equal("操作：关闭连接", CType(GetField(frm, "theStatusBar"), StatusBar).Panels(0).Text)
+            Assert.Equal("操作：关闭连接", StatusBarOf(frm).Panels(0).Text)
         Finally
             CloseMain(frm)
         End Try
@@ -80,7 +80,7 @@ Public Class CommandFileTests
     Public Sub ToolbarsMenu_HidesAndShowsAToolbar()
         Dim frm As FrmLMS = OpenMain()
         Try
-            Dim panel As ToolStripPanel = CType(GetField(frm, "theToolContainer"), ToolStripContainer).TopToolStripPanel
+            Dim panel As ToolStripPanel = ToolPanelOf(frm)
             Dim view As ToolStripMenuItem = CType(panel.Controls.OfType(Of MenuStrip)().Single().Items(1), ToolStripMenuItem)
             Dim bars As ToolStripMenuItem = view.DropDownItems.OfType(Of ToolStripMenuItem)().Single(Function(i) i.Text = "工具条")
             Dim item As ToolStripItem = bars.DropDownItems.OfType(Of ToolStripItem)().Single(Function(i) i.Text = "编辑工具条")

@@ -106,6 +106,14 @@ Public Module TestSupport
         Return Nothing
     End Function
 
+    Public Function ToolPanelOf(ByVal frm As FrmLMS) As ToolStripPanel
+        Return CType(GetField(frm, "theToolContainer"), ToolStripContainer).TopToolStripPanel
+    End Function
+
+    Public Function StatusBarOf(ByVal frm As FrmLMS) As StatusBar
+        Return CType(GetField(frm, "theStatusBar"), StatusBar)
+    End Function
+
     Public Function MapOf(ByVal frm As FrmLMS) As AxMapControl
         Return CType(GetField(frm, "mapcontrol"), AxMapControl)
     End Function

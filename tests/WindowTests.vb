@@ -12,7 +12,7 @@ Public Class WindowTests
         Dim map As ESRI.ArcGIS.MapControl.AxMapControl = MapOf(frm)
         Dim p As Point = CentreOn(map, 500000, 3380000)
         Mouse(map, "OnMouseMove", MouseButtons.None, p.X, p.Y)
-        Return CType(GetField(frm, "theStatusBar"), StatusBar)
+        Return StatusBarOf(frm)
     End Function
 
     <Fact>
@@ -44,7 +44,7 @@ Public Class WindowTests
     Public Sub ScaleBox_AppliesATypedScale_AndRefusesText()
         Dim frm As FrmLMS = OpenMain()
         Try
-            Dim panel As ToolStripPanel = CType(GetField(frm, "theToolContainer"), ToolStripContainer).TopToolStripPanel
+            Dim panel As ToolStripPanel = ToolPanelOf(frm)
             Dim box As ToolStripComboBox = CType(panel.Controls("MainTool"), ToolStrip).Items.OfType(Of ToolStripComboBox)().Single()
             box.Text = "5000"
             Key(box.ComboBox, Keys.Enter)
