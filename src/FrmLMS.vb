@@ -40,6 +40,8 @@ Partial Public Class FrmLMS
 		' LMS_Closing has already run; a Cancel there keeps the window, its map and its extent as they are.
 		If e.Cancel Then Exit Sub
 		InvokeCloseCommands()
+		' Runs last, since ArcObjects cannot be used after shutdown.
+		ESRI.ArcGIS.ADF.COMSupport.AOUninitialize.Shutdown()
 	End Sub
 
 	Private Sub FrmLMS_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
@@ -52,6 +54,8 @@ Partial Public Class FrmLMS
 		End If
 
 		loadControl(comfilepath)
+		' Without the map/TOC control the window has nothing to build; loadControl has already asked the application to exit.
+		If addcontrol Is Nothing Then Exit Sub
 
 		Dim frmSplash As New FrmSplashScreen(m_sysType)
 		frmSplash.Show()
@@ -310,6 +314,7 @@ Partial Public Class FrmLMS
 
 
 		Catch ex As Exception
+			MsgBox(ex.Message, MsgBoxStyle.Information, "提示")
 			Application.Exit()
 		End Try
 
@@ -473,6 +478,9 @@ Partial Public Class FrmLMS
 			pWSE.StopEditOperation()
 			mapcontrol.ActiveView.Refresh()
 		Catch ex As Exception
+			' A delete that fails midway takes back the deletions already made in this operation.
+			Dim pWSE2 As IWorkspaceEdit2 = TryCast(CommMod.m_pWorkSpace, IWorkspaceEdit2)
+			If pWSE2 IsNot Nothing AndAlso pWSE2.IsInEditOperation Then pWSE2.AbortEditOperation()
 			MsgBox(ex.Message, vbInformation, "提示")
 		End Try
 	End Sub
@@ -482,16 +490,13 @@ Partial Public Class FrmLMS
 		If Not m_pWorkspaceEdit Is Nothing Then
 			If m_pWorkspaceEdit.IsBeingEdited Then
 				Dim exitCheck As New ExitAppCheck(mapcontrol.Object) 'Exit Application
-				' Cancel keeps the form open and also skips the shutdown below.
+				' Cancel keeps the form open, and FormClosing then skips the close commands and the shutdown.
 				If exitCheck.StopEditNew = MsgBoxResult.Cancel Then
 					e.Cancel = True
 					Exit Sub
 				End If
 			End If
 		End If
-
-		' Runs last, since ArcObjects cannot be used after shutdown.
-		ESRI.ArcGIS.ADF.COMSupport.AOUninitialize.Shutdown()
 	End Sub
 
 

@@ -29,6 +29,12 @@ Namespace ESRI.ArcGIS.Geodatabase
         Function IsBeingEdited() As Boolean
         Sub StartEditOperation()
         Sub StopEditOperation()
+        Sub AbortEditOperation()
+    End Interface
+
+    Public Interface IWorkspaceEdit2
+        Inherits IWorkspaceEdit
+        ReadOnly Property IsInEditOperation() As Boolean
     End Interface
 
     Public Interface IFeatureWorkspace

@@ -11,7 +11,7 @@
 ' - Each feature class is a table (OBJECTID INTEGER PRIMARY KEY, SHAPE_X REAL, SHAPE_Y REAL, ...attributes).
 ' - Any other table is a plain table (e.g. DM_DIC).
 ' An edit session is one transaction on the workspace's connection: StopEditing(True) commits it,
-' StopEditing(False) rolls it back.
+' StopEditing(False) rolls it back. An edit operation is a savepoint inside it.
 Imports System.IO
 Imports Mono.Data.Sqlite
 Imports ESRI.ArcGIS.Geometry
@@ -73,10 +73,11 @@ Namespace ESRI.ArcGIS.Geodatabase
 
     ''' <summary>One SQLite database with one open connection (see the top of this file).</summary>
     Public Class SqliteWorkspace
-        Implements IWorkspace, IWorkspaceEdit, IFeatureWorkspace
+        Implements IWorkspace, IWorkspaceEdit2, IFeatureWorkspace
         Private ReadOnly m_pathName As String
         Private m_conn As SqliteConnection
         Private m_tx As SqliteTransaction
+        Private m_inOperation As Boolean
 
         ''' <summary>Opens the existing file dbFile; pathName is what PathName gives back.</summary>
         Friend Sub New(ByVal pathName As String, ByVal dbFile As String)
@@ -203,6 +204,7 @@ Namespace ESRI.ArcGIS.Geodatabase
             If m_tx Is Nothing Then Throw New InvalidOperationException("The workspace is not being edited.")
             Dim tx As SqliteTransaction = m_tx
             m_tx = Nothing
+            m_inOperation = False
             If saveEdits Then tx.Commit() Else tx.Rollback()
             tx.Dispose()
         End Sub
@@ -211,13 +213,28 @@ Namespace ESRI.ArcGIS.Geodatabase
             Return m_tx IsNot Nothing
         End Function
 
-        ''' <summary>No-op: the edit session's transaction holds every change.</summary>
+        ''' <summary>An edit operation is a savepoint in the edit session's transaction.</summary>
         Public Sub StartEditOperation() Implements IWorkspaceEdit.StartEditOperation
+            ExecuteSQL("SAVEPOINT edit_operation")
+            m_inOperation = True
         End Sub
 
-        ''' <summary>No-op: the edit session's transaction holds every change.</summary>
         Public Sub StopEditOperation() Implements IWorkspaceEdit.StopEditOperation
+            ExecuteSQL("RELEASE edit_operation")
+            m_inOperation = False
         End Sub
+
+        ''' <summary>Takes back the changes made since StartEditOperation.</summary>
+        Public Sub AbortEditOperation() Implements IWorkspaceEdit.AbortEditOperation
+            ExecuteSQL("ROLLBACK TO edit_operation")
+            StopEditOperation()
+        End Sub
+
+        Public ReadOnly Property IsInEditOperation() As Boolean Implements IWorkspaceEdit2.IsInEditOperation
+            Get
+                Return m_inOperation
+            End Get
+        End Property
     End Class
 
     ''' <summary>Field names and rows of a query, read into memory.</summary>
