@@ -70,9 +70,9 @@ Public Class LoadWinformsMenuStrip
                 Dim msg As String = parseItemNode(item, subMenu)
                 If 0 < msg.Length Then
                     errMsg += msg + vbCr
-                Else
-                    coll.Add(item)
                 End If
+                ' A submenu stays with the children that loaded; only a failed plain item is left out.
+                If 0 = msg.Length OrElse subMenu.HasChildNodes Then coll.Add(item)
 
             Next
         Catch ex As Exception

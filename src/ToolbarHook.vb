@@ -79,15 +79,13 @@ Public Class LoadContextMenuWinForms
             End If
 
             Try
-                ' An item is added only when its parse reports nothing. If any child of a
-                ' submenu fails, the whole submenu item is dropped and the child's message is
-                ' reported.
+                ' A plain item is added only when its parse reports nothing. A submenu stays
+                ' with the children that loaded, and a failed child's message is reported.
                 Dim errReport As String = parseItemNode(mi, child)
                 If 0 < errReport.Length Then
                     reportStr &= errReport & vbCr
-                Else
-                    coll.Add(mi)
                 End If
+                If 0 = errReport.Length OrElse child.HasChildNodes Then coll.Add(mi)
             Catch ex As Exception
                 reportStr = reportStr & "处理[" & caption & "]时异常：" & ex.Message & vbCr
             End Try
@@ -134,7 +132,7 @@ Public Class LoadContextMenuWinForms
         Catch ex As Exception
             Dim caption As String = XmlParser.readAttribute(node, "caption", String.Empty)
             lms_log("{0}:{1}", caption, ex.StackTrace)
-            Return String.Format("处理菜单项[{0}]-异常：\n{1}", caption, ex.Message)
+            Return String.Format("处理菜单项[{0}]-异常：{1}{2}", caption, vbCrLf, ex.Message)
         End Try
         Return String.Empty
     End Function
@@ -232,8 +230,8 @@ Public Class LoadWinformsToolStrip
             ' row picks the line of the top panel that the strip joins.
             m_container.TopToolStripPanel.Join(strip, row)
         Catch ex As Exception
-            ' Any failure while building the strip discards the whole strip.
-            MsgBox(sbCaption, MsgBoxStyle.Information, sbName)
+            ' Any failure while building the strip discards the whole strip, and its cause is shown.
+            MsgBox(sbCaption & vbCrLf & ex.Message, MsgBoxStyle.Information, sbName)
         End Try
     End Sub
 

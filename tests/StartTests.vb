@@ -28,15 +28,24 @@ End Class
 <Collection("window")>
 Public Class CommandFileTests
     <Fact>
-    Public Sub Start_SystemCommandFileWinsOverTheSharedOne()
+    Public Sub Start_SystemCommandFileWinsOverTheSharedOne_AMenuKeepsTheItemsThatLoad()
         Dim common As String = IO.Path.Combine(Application.StartupPath, "MainFrameCommands.xml")
         Dim own As String = IO.Path.Combine(Application.StartupPath, "MainFrameCommands_Plan.xml")
-        IO.File.WriteAllText(own, IO.File.ReadAllText(common).Replace("编辑(&amp;E)", "规划(&amp;P)"))
+        Dim bad As String = "<item name='Bad' caption='坏' path='MelreRiaLMSSurveyLmsMainForm.exe' classname='Nope.Missing' />"
+        IO.File.WriteAllText(own, IO.File.ReadAllText(common).Replace("编辑(&amp;E)"">", "规划(&amp;P)"">" & bad))
+        Dim told As Boolean = False
+        AnswerNext("MessageBox", Sub(f)
+                                     told = True
+                                     ClickButton(f, "OK")
+                                 End Sub)
         Dim frm As FrmLMS = Nothing
         Try
             frm = OpenMain("Plan")
             Dim panel As ToolStripPanel = ToolPanelOf(frm)
-            Assert.Equal("规划(&P)", panel.Controls.OfType(Of MenuStrip)().Single().Items(2).Text)
+            Dim plan As ToolStripMenuItem = CType(panel.Controls.OfType(Of MenuStrip)().Single().Items(2), ToolStripMenuItem)
+            Assert.Equal("规划(&P)", plan.Text)
+            Assert.Equal({"选择要素", "捕捉设置(F7)"}, plan.DropDownItems.Cast(Of ToolStripItem)().Select(Function(i) i.Text))
+            Assert.True(told)
             Assert.StartsWith("LMS-Plan(", frm.Text)
         Finally
             IO.File.Delete(own)
