@@ -63,7 +63,7 @@ Public Class CmdOpenFileGDB
             ' The owning form is found from the map display handle, and the cast throws if it
             ' is not an FrmLMS. Open commands are closed before the data is reloaded, and app
             ' info is initialised last.
-            With DirectCast(Control.FromHandle(hWnd).FindForm, FrmLMS)
+            With DirectCast(Control.FromChildHandle(hWnd).FindForm, FrmLMS)
                 .InvokeCloseCommands()
                 .LoadData(True, True)
                 .InitAppInfo()

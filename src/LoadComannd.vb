@@ -133,6 +133,8 @@ Partial Public Class LoadComannd
                     diagnostic_msg = "下列菜单项没能成功加载\{" + diagnostic_msg + "\}"
                 End If
                 If 0 < diagnostic_msg.Length Then MsgBox(diagnostic_msg, MsgBoxStyle.Exclamation, xmlFile)
+                ' Shown once: the closing message below reports only the context menus.
+                diagnostic_msg = String.Empty
             End If
             ' Row 0 puts the main menu at the top of the top panel.
             m_stripContainer.TopToolStripPanel.Join(Me.m_topMenu, 0)

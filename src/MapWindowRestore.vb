@@ -25,6 +25,8 @@ Friend Class MapWindowRestore
         Dim str As String
         Dim hash As Hashtable = readDictionary(LX)
         str = hash.Item(DM)
+        ' With no extent saved yet, the extent is left unchanged.
+        If str Is Nothing Then Return
         ' The text must be in the four-number format written by encodeEnvelope.
         map.ActiveView.Extent = decodeEnvelope(str)
         map.ActiveView.Refresh()

@@ -20,7 +20,8 @@ Module OpenLmsDatabase
             Exit Sub
         End If
         openLmsFile(openFileDialog1.FileName, hwnd,  checkLMSDB)
-        If workspace IsNot Nothing AndAlso Marshal.IsComObject(workspace) Then
+        ' Only a workspace that the open replaced is released; a refused file keeps the current one in use.
+        If workspace IsNot Nothing AndAlso workspace IsNot CommBase.CommMod.m_pWorkSpace AndAlso Marshal.IsComObject(workspace) Then
             ' FinalReleaseComObject drops every reference held through this wrapper, so any other
             ' variable holding this object can no longer use it.
             Marshal.FinalReleaseComObject(workspace)
@@ -53,7 +54,7 @@ Module OpenLmsDatabase
         End If
         CommBase.CommMod.setDatabase2Config(DBType, filename)
         '将mdb文件链接到数据库
-        Dim frm As FrmLMS = Control.FromHandle(hMainForm).FindForm
+        Dim frm As FrmLMS = Control.FromChildHandle(hMainForm).FindForm
         frm.InvokeCloseCommands()
         frm.LoadData(True, checkLMSDB)
         frm.InitAppInfo()
