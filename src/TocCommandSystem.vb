@@ -98,10 +98,10 @@ Public Class TocCommandSystem
                 ' Other buttons, such as the middle one, do nothing.
                 If (button = 2) Then
                     '右键点击，需要显示TOC菜单，默认是选中该图层，只可以编辑当前图层
-                    Dim windowhandle As IntPtr = New System.IntPtr(toc.ActiveView.ScreenDisplay.hWnd)
-                    ' The menu's owner is the form holding the map display.
-                    Dim frm As Form = Control.FromHandle(windowhandle).FindForm
-                    tocMenu.Show(frm, New System.Drawing.Point(x, y))
+                    Dim windowhandle As IntPtr = New System.IntPtr(toc.hWnd)
+                    ' The menu's owner is the TOC's own window, in whose coordinates x and y are given.
+                    Dim tocWindow As Control = Control.FromChildHandle(windowhandle)
+                    tocMenu.Show(tocWindow, New System.Drawing.Point(x, y))
                 End If
             End If
         Catch ex As Exception

@@ -13,6 +13,7 @@ Namespace ESRI.ArcGIS.TOCControl
 
     Public Interface ITOCControl2
         ReadOnly Property ActiveView() As IActiveView
+        ReadOnly Property hWnd() As Integer
         Sub SetBuddyControl(ByVal buddy As Object)
         Sub Update()
         Sub HitTest(ByVal x As Integer, ByVal y As Integer, ByRef itemType As esriTOCControlItem, ByRef basicMap As IBasicMap, ByRef layer As ILayer, ByRef unk As Object, ByRef data As Object)
@@ -52,6 +53,11 @@ Namespace ESRI.ArcGIS.TOCControl
             Get
                 If m_buddy Is Nothing Then Return Nothing
                 Return m_buddy.ActiveView
+            End Get
+        End Property
+        Public ReadOnly Property hWnd() As Integer Implements ITOCControl2.hWnd
+            Get
+                Return Handle.ToInt32()
             End Get
         End Property
         ''' <summary>An AxMapControl or its MapControl.</summary>
