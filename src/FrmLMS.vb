@@ -90,7 +90,7 @@ Partial Public Class FrmLMS
 		theToolContainer.TopToolStripPanel.AutoSize = False
 
 		Dim toolbar As ToolStrip = Me.getToolBarByName("MainTool", "主工具条")
-		Dim scaleBarCtl As ScaleBar = New ScaleBar(CType(mapcontrol, Object), toolbar)
+		Dim scaleBarCtl As ScaleBar = New ScaleBar(mapcontrol, toolbar)
 
 		init_commands = cmdLoader.getinit_commands()
 		close_commands = cmdLoader.getclose_commands()
@@ -294,13 +294,13 @@ Partial Public Class FrmLMS
 				' Only the first child of the first control element is read; it needs
 				' classname and path attributes, and path is relative to the startup folder.
 				Dim nd As XmlNode = nds(0).ChildNodes.Item(0)
-				Dim updateXmlDLLName As String = nd.Attributes("classname").Value
-				Dim updateXmlDLLPath As String = nd.Attributes("path").Value
-				updateXmlDLLPath = Application.StartupPath & "\" & updateXmlDLLPath
-				Dim dll As Assembly = Assembly.LoadFrom(updateXmlDLLPath)
+				Dim controlClassName As String = nd.Attributes("classname").Value
+				Dim controlDllPath As String = nd.Attributes("path").Value
+				controlDllPath = Application.StartupPath & "\" & controlDllPath
+				Dim dll As Assembly = Assembly.LoadFrom(controlDllPath)
 				' CreateInstance ignores case here and returns Nothing when the class is not
 				' found, which the check below turns into an exit.
-				addcontrol = CType(dll.CreateInstance(updateXmlDLLName, True), LMS_Control.IAddControl)
+				addcontrol = CType(dll.CreateInstance(controlClassName, True), LMS_Control.IAddControl)
 
 			End If
 			If addcontrol Is Nothing Then
@@ -383,32 +383,31 @@ Partial Public Class FrmLMS
 		Dim pWSE As IWorkspaceEdit = CType(CommMod.m_pWorkSpace, IWorkspaceEdit)
 		If pWSE Is Nothing Then Return
 		mUtilHelper.Map = mapcontrol.Object
-		' Windows key codes: 46 Delete, 87/83/65/68 W/S/A/D pan, 81/69 Q/E zoom, 119 F8
-		' toggles snapping, 118 F7 opens snapping settings.
-		If e.keyCode = 46 Then
+		' W/S/A/D pan, Q/E zoom, F8 toggles snapping, F7 opens snapping settings.
+		If e.keyCode = Keys.Delete Then
 			' Deletion is limited to the Survey system, an active edit session and a non-empty
 			' selection.
 			If pWSE.IsBeingEdited AndAlso pMap.SelectionCount > 0 AndAlso m_sysType = "Survey" Then
 				'正在编辑状态
 				delSelectedFeatures(pMap)
 			End If
-		ElseIf e.keyCode = 87 Then 'MapMove
+		ElseIf e.keyCode = Keys.W Then 'MapMove
 			mUtilHelper.MapMove(emMapMoveDirection.MapMove_Up, -1, -1)
-		ElseIf e.keyCode = 83 Then
+		ElseIf e.keyCode = Keys.S Then
 			mUtilHelper.MapMove(emMapMoveDirection.MapMove_Down, -1, -1)
-		ElseIf e.keyCode = 65 Then
+		ElseIf e.keyCode = Keys.A Then
 			mUtilHelper.MapMove(emMapMoveDirection.MapMove_Left, -1, -1)
-		ElseIf e.keyCode = 68 Then
+		ElseIf e.keyCode = Keys.D Then
 			mUtilHelper.MapMove(emMapMoveDirection.MapMove_Right, -1, -1)
-		ElseIf e.keyCode = 81 Then 'MapZoom
+		ElseIf e.keyCode = Keys.Q Then 'MapZoom
 			' Zoom centres on the last position from OnMouseMove; before any mouse move this
 			' is 0,0.
 			mUtilHelper.MapMove(emMapMoveDirection.MapZoom_Out, intZoomX, intZoomY)
-		ElseIf e.keyCode = 69 Then
+		ElseIf e.keyCode = Keys.E Then
 			mUtilHelper.MapMove(emMapMoveDirection.MapZoom_In, intZoomX, intZoomY)
-		ElseIf e.keyCode = 119 Then
+		ElseIf e.keyCode = Keys.F8 Then
 			CommMod.TurnSnap()
-		ElseIf e.keyCode = 118 Then
+		ElseIf e.keyCode = Keys.F7 Then
 			Me.executeMenuItem(m_commands.findCommand("MelreRia.LMS.Survey.SystemSetting.SouthEditingSnappingCommand"))
 		Else
 			' Other keys return without refreshing command states.
@@ -486,9 +485,9 @@ Partial Public Class FrmLMS
 	End Sub
 
 	Private Sub LMS_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
-		Dim m_pWorkspaceEdit As IWorkspaceEdit = CType(CommMod.m_pWorkSpace, IWorkspaceEdit)
-		If Not m_pWorkspaceEdit Is Nothing Then
-			If m_pWorkspaceEdit.IsBeingEdited Then
+		Dim pWSE As IWorkspaceEdit = CType(CommMod.m_pWorkSpace, IWorkspaceEdit)
+		If Not pWSE Is Nothing Then
+			If pWSE.IsBeingEdited Then
 				Dim exitCheck As New ExitAppCheck(mapcontrol.Object) 'Exit Application
 				' Cancel keeps the form open, and FormClosing then skips the close commands and the shutdown.
 				If exitCheck.StopEditNew = MsgBoxResult.Cancel Then
