@@ -64,8 +64,8 @@ Public Class LoadContextMenuWinForms
                 ' Keeps only the part after the last "+", so "Ctrl+S" becomes "S" and the text
                 ' reads "caption(S)". The key is only shown in the text; no keyboard binding
                 ' is set.
-                Dim langs() As String = stMenuShortcut.Split(New Char() {"+"c})
-                stMenuShortcut = langs(langs.Length - 1)
+                Dim parts() As String = stMenuShortcut.Split(New Char() {"+"c})
+                stMenuShortcut = parts(parts.Length - 1)
             End If
 
             If sDivide.Contains("1") Then
@@ -73,8 +73,8 @@ Public Class LoadContextMenuWinForms
             End If
             mi = New MenuItem(caption)
             If stMenuShortcut IsNot String.Empty Then   '快捷方式
-                Dim Dog() As String = stMenuShortcut.Split(New Char() {"+"c})
-                Dim mainkey As String = Dog(Dog.Length - 1)
+                Dim parts() As String = stMenuShortcut.Split(New Char() {"+"c})
+                Dim mainkey As String = parts(parts.Length - 1)
                 mi.Text = caption & "(" & mainkey & ")"
             End If
 
@@ -199,7 +199,6 @@ Public Class LoadWinformsToolStrip
     ''' <param name="barNode">菜单栏结点</param>
     Private Sub loadToolStrip(ByVal barNode As System.Xml.XmlNode)
         If barNode.Attributes Is Nothing Then Return
-        Dim barname As String = XmlParser.readAttribute(barNode, "name", "ToolBar")
         ' m_cmdcat is shared by every button of this toolbar and stays set until the next
         ' toolbar is loaded.
         m_cmdcat = XmlParser.readAttribute(barNode, "cmdcat", "tool")
@@ -212,11 +211,10 @@ Public Class LoadWinformsToolStrip
         sbName = barNode.Attributes("name").Value
         sbCaption = barNode.Attributes("caption").Value
         sbVisible = CBool(barNode.Attributes("visible").Value)
-        m_cmdcat = XmlParser.readAttribute(barNode, "cmdcat", "tool")
-        Dim sku As String
-        sku = XmlParser.readAttribute(barNode, "row", "1")
+        Dim rowText As String
+        rowText = XmlParser.readAttribute(barNode, "row", "1")
         ' A non-numeric row throws. It is handled the same way as a missing attribute.
-        Dim row As Integer = CInt(sku)
+        Dim row As Integer = CInt(rowText)
 
         Try
             Dim strip As New ToolStrip
@@ -334,10 +332,7 @@ Public Class LoadStartupCommands
         Dim reportStr As String = ""
 
         '加载子结点定义的命令
-        Dim children As XmlNodeList = node.ChildNodes
-        For Each child As XmlNode In children
-            Dim name As String = XmlParser.readAttribute(child, "name", String.Empty)
-            Dim classname As String = XmlParser.readAttribute(child, "classname", String.Empty)
+        For Each child As XmlNode In node.ChildNodes
             Dim cmd As ICommand = commands.parseCommand(child)
             ' Children whose command parses to Nothing are left out, and nothing is added to
             ' the report.
@@ -400,36 +395,36 @@ Partial Public Class CStatusBar
                 ByVal Y As Integer, ByVal mapX As Double, ByVal mapY As Double)
         ' Moves made while Button is 4 leave every panel unchanged.
         If Button = 4 Then Exit Sub
-        Dim pEditor As ESRI.ArcGIS.Geometry.IPoint
+        Dim pPoint As ESRI.ArcGIS.Geometry.IPoint
 
         ' The map's spatial reference must be a projected coordinate system. A geographic one
         ' fails this cast, and Nothing fails on the next line.
         Dim projCoord As ESRI.ArcGIS.Geometry.IProjectedCoordinateSystem = m_pMapControl.Map.SpatialReference
         Dim sUnits As String
         ' The central meridian is read in degrees.
-        Dim mes As String = projCoord.CentralMeridian(True)
+        Dim meridian As String = projCoord.CentralMeridian(True)
 
         ' "#.00" drops a leading zero, so 0 shows as ".00" and 500000 as "500000.00".
-        StatusBarPanel6.Text = "中央子午线：" & mes & ",东伪偏移：" & Format(projCoord.FalseEasting, "#.00")
-        pEditor = New ESRI.ArcGIS.Geometry.PointClass  '定位
+        StatusBarPanel6.Text = "中央子午线：" & meridian & ",东伪偏移：" & Format(projCoord.FalseEasting, "#.00")
+        pPoint = New ESRI.ArcGIS.Geometry.PointClass  '定位
 
-        pEditor.X = mapX
-        pEditor.Y = mapY
+        pPoint.X = mapX
+        pPoint.Y = mapY
         ' The unit comes from the shared CommonMapView.m_MapUnit, not from the map. For any
         ' other unit, the X and Y panels keep their previous text.
         Select Case MelreRia.LMS.Survey.MapView.CommonMapView.m_MapUnit
             Case ESRI.ArcGIS.esriSystem.esriUnits.esriMeters
                 ' For example, 3512345.678 shows as "3,512,345.68".
-                sUnits = Format(pEditor.X, "###,###,###.##")
+                sUnits = Format(pPoint.X, "###,###,###.##")
                 Me.StatusBarPanel3.Text = "X：" & sUnits & " 米"
-                sUnits = Format(pEditor.Y, "###,###,###.##")
+                sUnits = Format(pPoint.Y, "###,###,###.##")
                 Me.StatusBarPanel4.Text = "Y：" & sUnits & " 米"
             Case ESRI.ArcGIS.esriSystem.esriUnits.esriKilometers
                 ' Converts metres to kilometres. For example, 3512345.678 m shows as
                 ' "3,512.35".
-                sUnits = Format(pEditor.X * 0.001, "###,###,###.##")
+                sUnits = Format(pPoint.X * 0.001, "###,###,###.##")
                 Me.StatusBarPanel3.Text = "X：" & sUnits & " 公里"
-                sUnits = Format(pEditor.Y * 0.001, "###,###,###.##")
+                sUnits = Format(pPoint.Y * 0.001, "###,###,###.##")
                 Me.StatusBarPanel4.Text = "Y：" & sUnits & " 公里"
             Case ESRI.ArcGIS.esriSystem.esriUnits.esriDecimalDegrees
                 Dim lCM As Integer = projCoord.CentralMeridian(True)
@@ -440,11 +435,8 @@ Partial Public Class CStatusBar
                     End If
                     iCor = iCor + 1
                 Next
-                Dim pSpatialReferenceFactory As New ESRI.ArcGIS.Geometry.SpatialReferenceEnvironmentClass
-
-                Dim pGeographicCS As ESRI.ArcGIS.Geometry.IGeographicCoordinateSystem = pSpatialReferenceFactory.CreateGeographicCoordinateSystem(CType(4610, Integer))
-                pGeographicCS = projCoord.GeographicCoordinateSystem
-                With pEditor
+                Dim pGeographicCS As ESRI.ArcGIS.Geometry.IGeographicCoordinateSystem = projCoord.GeographicCoordinateSystem
+                With pPoint
                     ' Projects the point from the map's projected system onto that system's
                     ' own geographic system, so X becomes longitude and Y latitude in degrees.
                     .SpatialReference = projCoord
@@ -452,22 +444,22 @@ Partial Public Class CStatusBar
                 End With
                 Dim d As Double
                 Dim degX, degY As Integer
-                Dim hy, hm As Integer
-                Dim dr, dm As Integer
+                Dim minY, secY As Integer
+                Dim minX, secX As Integer
                 ' Splits decimal degrees into degrees, minutes and seconds, with seconds
                 ' floored rather than rounded. For example, 116.4075 gives 116, then 0.4075*60
                 ' = 24.45 gives 24', then 0.45*60 = 27 gives 27".
-                degX = Math.Truncate(pEditor.X)
-                d = (pEditor.X - degX) * 60
-                dr = Math.Truncate(d)
-                dm = Math.Floor((d - dr) * 60)
-                degY = Math.Truncate(pEditor.Y)
-                d = (pEditor.Y - degY) * 60
-                hy = Math.Truncate(d)
-                hm = Math.Floor((d - hy) * 60)
-                sUnits = CStr(degX) & "°" & CStr(dr) & "'" & CStr(dm) & """" & " E"
+                degX = Math.Truncate(pPoint.X)
+                d = (pPoint.X - degX) * 60
+                minX = Math.Truncate(d)
+                secX = Math.Floor((d - minX) * 60)
+                degY = Math.Truncate(pPoint.Y)
+                d = (pPoint.Y - degY) * 60
+                minY = Math.Truncate(d)
+                secY = Math.Floor((d - minY) * 60)
+                sUnits = CStr(degX) & "°" & CStr(minX) & "'" & CStr(secX) & """" & " E"
                 Me.StatusBarPanel3.Text = "经度：" & sUnits
-                sUnits = CStr(degY) & "°" & CStr(hy) & "'" & CStr(hm) & """" & " N"
+                sUnits = CStr(degY) & "°" & CStr(minY) & "'" & CStr(secY) & """" & " N"
                 Me.StatusBarPanel4.Text = "纬度：" & sUnits
         End Select
     End Sub
