@@ -18,7 +18,6 @@ Public Class LoadWinformsMenuStrip
     ''' handler key. Returns the collected error text, which is empty when every item loaded.
     ''' </summary>
     Public Function loadMenuBar(ByVal node As Xml.XmlNode) As String
-        Dim name As String = XmlParser.readAttribute(node, "name", "Menu")
         m_cmdcat = XmlParser.readAttribute(node, "cmdcat", "menu")
         Dim errmsg As String = loadToolStripMenu(m_menuStrip.Items, node)
         Return errmsg
@@ -46,14 +45,14 @@ Public Class LoadWinformsMenuStrip
                 Dim shortcut As String = XmlParser.readAttribute(subMenu, "shortcut", String.Empty)
                 Dim BeginGroup As String = XmlParser.readAttribute(subMenu, "BeginGroup", String.Empty)
 
-                Dim bar() As String
-                Dim mycaption As String
+                Dim parts() As String
+                Dim mainKey As String
 
                 If shortcut IsNot String.Empty Then
                     ' Only the key after the last "+" is kept. For example, "Ctrl+O" becomes
                     ' "O".
-                    bar = shortcut.Split("+"c)
-                    shortcut = bar(bar.Length - 1)
+                    parts = shortcut.Split("+"c)
+                    shortcut = parts(parts.Length - 1)
                 End If
 
                 ' A "1" anywhere in BeginGroup adds a separator before the item, even if the
@@ -61,11 +60,11 @@ Public Class LoadWinformsMenuStrip
                 If BeginGroup.Contains("1") Then addSeparator(coll)
                 Dim item As New ToolStripMenuItem(caption)
                 If shortcut IsNot String.Empty Then
-                    bar = shortcut.Split("+"c)
-                    mycaption = bar(bar.Length - 1)
+                    parts = shortcut.Split("+"c)
+                    mainKey = parts(parts.Length - 1)
                     ' For example, caption "Open" with shortcut "Ctrl+O" is shown as
                     ' "Open(O)". Only the text changes, and no key binding is set.
-                    item.Text = caption + "(" + mycaption + ")"
+                    item.Text = caption + "(" + mainKey + ")"
                 End If
                 Dim msg As String = parseItemNode(item, subMenu)
                 If 0 < msg.Length Then
