@@ -117,7 +117,6 @@ Partial Public Class LoadComannd
         Dim xmlDoc As Xml.XmlDocument
         Dim MenuBarNodes As Xml.XmlNodeList
         Dim diagnostic_msg As String = String.Empty
-        Dim diag_info As String = String.Empty
         '先清空顶级菜单和工具栏
         Me.m_topMenu = New MenuStrip
         Try
@@ -176,7 +175,7 @@ Partial Public Class LoadComannd
             End If
 
         Catch ex As Exception
-            MsgBox(diag_info + ex.Message, MsgBoxStyle.Information, "提示")
+            MsgBox(ex.Message, MsgBoxStyle.Information, "提示")
 
         End Try
     End Sub
@@ -508,8 +507,8 @@ Partial Public Class LoadComannd
                 Try
                     o.Enabled = cmd.Enabled
                     If TypeOf o Is ToolStripButton Then
-                        Dim bar As ToolStripButton = CType(o, ToolStripButton)
-                        bar.Checked = cmd.Checked
+                        Dim btn As ToolStripButton = CType(o, ToolStripButton)
+                        btn.Checked = cmd.Checked
                     End If
                 Catch ex As Exception
                     m_diagnostic_msg = m_diagnostic_msg + o.Tag + "{" + ex.Message + "}" + vbCrLf
