@@ -47,7 +47,6 @@ Friend Class MapWindowRestore
         Dim cur As ICursor = tbl.Search(getQuery, True)
         Dim exists As Boolean
         Try
-            Dim fi As Integer = cur.FindField("MC")
             Dim row As IRow = cur.NextRow
             exists = row IsNot Nothing
         Finally
@@ -73,12 +72,12 @@ Friend Class MapWindowRestore
         Return String.Format(str, env.XMin, env.YMin, env.XMax, env.YMax)
     End Function
     Private Function decodeEnvelope(ByVal str As String) As IEnvelope
-        Dim armes() As String
-        armes = str.Split(","c)
-        Dim minx As Double = Double.Parse(armes(0))
-        Dim miny As Double = Double.Parse(armes(1))
-        Dim maxx As Double = Double.Parse(armes(2))
-        Dim maxy As Double = Double.Parse(armes(3))
+        Dim coords() As String
+        coords = str.Split(","c)
+        Dim minx As Double = Double.Parse(coords(0))
+        Dim miny As Double = Double.Parse(coords(1))
+        Dim maxx As Double = Double.Parse(coords(2))
+        Dim maxy As Double = Double.Parse(coords(3))
         Dim env As IEnvelope = New EnvelopeClass
         ' The map's spatial reference is set first, so the stored numbers are read in the
         ' map's units.

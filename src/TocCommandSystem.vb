@@ -83,11 +83,11 @@ Public Class TocCommandSystem
         Try
             Dim map As ESRI.ArcGIS.Carto.IBasicMap = Nothing
             Dim unknown As Object = Nothing
-            Dim lo As Object = Nothing
+            Dim data As Object = Nothing
 
             ' HitTest sets clyr by reference. The field keeps it so the popup and the click act on
             ' the layer under the last mouse down. It is Nothing when no layer was hit.
-            toc.HitTest(x, y, item, map, clyr, unknown, lo) '获取点击的图层
+            toc.HitTest(x, y, item, map, clyr, unknown, data) '获取点击的图层
 
             If (button = 1) Then
                 If clyr Is Nothing Then Exit Sub '如果是空的话，需要处理的
